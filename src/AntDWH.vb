@@ -51,6 +51,7 @@ Public Class AntDWH
             intMinutos = 10
             'Detiene el proceso
             tmrProceso.Enabled = False
+            tmrUpdate.Enabled = False
             'Muestra el gif
             Me.pbUpdate.Visible = True
             'Muestra el label de procesando
