@@ -129,6 +129,7 @@ Public Class AntDWH
         Dim tran As SqlTransaction
         Dim cmd As New SqlCommand
         Dim strSQL As String = ""
+        Dim strFiltro As String
 
         'Inicia la transacción
         tran = cn.BeginTransaction(IsolationLevel.ReadUncommitted)
@@ -203,18 +204,19 @@ Public Class AntDWH
         End Try
 
         ' The delete and the later insert must cover the same dates, or rows are lost or
-        ' duplicated. Both build their WHERE clause from the same radio button and pickers, so
-        ' change them together.
+        ' duplicated. The WHERE clause is built once, here, and the insert reuses it, so a
+        ' change of the controls or of the date during the run does not reach the insert.
         strSQL = "DELETE FROM Ventas "
         strSQL += "WHERE "
         ' When checked, only today's date is cleared and reloaded. Otherwise BETWEEN includes both
         ' end dates, and if the start picker is after the end picker nothing is deleted or
         ' inserted.
         If Me.rbHistSem.Checked Then
-            strSQL += "FechaEmiDoc = '" & Format(Now, "yyyyMMdd") & "'"
+            strFiltro = "FechaEmiDoc = '" & Format(Now, "yyyyMMdd") & "'"
         Else
-            strSQL += "FechaEmiDoc BETWEEN '" & Format(Me.dtFecIni.Value, "yyyyMMdd") & "' AND '" & Format(Me.dtFecFin.Value, "yyyyMMdd") & "'"
+            strFiltro = "FechaEmiDoc BETWEEN '" & Format(Me.dtFecIni.Value, "yyyyMMdd") & "' AND '" & Format(Me.dtFecFin.Value, "yyyyMMdd") & "'"
         End If
+        strSQL += strFiltro
 
         cmd.CommandText = strSQL
 
@@ -421,12 +423,8 @@ Public Class AntDWH
             strSQL += ",[Break6] "
             strSQL += "FROM [ant].[dbo].[viewVentas] "
             strSQL += "WHERE "
-            ' Must stay identical to the delete condition above.
-            If Me.rbHistSem.Checked Then
-                strSQL += "FechaEmiDoc = '" & Format(Now, "yyyyMMdd") & "'"
-            Else
-                strSQL += "FechaEmiDoc BETWEEN '" & Format(Me.dtFecIni.Value, "yyyyMMdd") & "' AND '" & Format(Me.dtFecFin.Value, "yyyyMMdd") & "'"
-            End If
+            ' The same condition as the delete above.
+            strSQL += strFiltro
             cmd.CommandText = strSQL
 
             cmd.ExecuteScalar()
@@ -462,10 +460,13 @@ Public Class AntDWH
     End Sub
 
     ''' <summary>
-    ''' Runs after success, after failure, and after an early exit from DoWork alike. The first
-    ''' countdown tick after this shows 9:59.
+    ''' Runs after success, after failure, and after an early exit from DoWork alike, and shows an
+    ''' error that DoWork did not catch. The first countdown tick after this shows 9:59.
     ''' </summary>
     Private Sub bgwProceso_RunWorkerCompleted(sender As Object, e As RunWorkerCompletedEventArgs) Handles bgwProceso.RunWorkerCompleted
+        If e.Error IsNot Nothing Then
+            Me.lblProcesando.Text = Format(Now, "dd/MM/yyyy HH:mm:ss") & " Ocurrió el siguiente error: '" & e.Error.Message & "'."
+        End If
 
         intSegundos = 0
         intMinutos = 10

@@ -128,7 +128,15 @@ Public Class AntDWHTests
         f.rbRangoFechas.Checked = True
         f.dtFecIni.Value = Today.AddDays(-3)
         f.dtFecFin.Value = Today.AddDays(-1)
-        Iniciar()
+        ' Each deleted row takes a while, and the start date is moved during the delete: the
+        ' insert still covers the dates that were deleted.
+        Sql("CREATE TABLE n AS WITH RECURSIVE c(x) AS (SELECT 1 UNION ALL SELECT x + 1 FROM c WHERE x < 5000) SELECT x FROM c")
+        Sql("CREATE TRIGGER lento BEFORE DELETE ON Ventas BEGIN SELECT sum(a.x * b.x) FROM n a, n b; END")
+        f.btnIniciar.PerformClick()
+        Dim cambio = Now.AddSeconds(1)
+        Espera(Function() Now > cambio)
+        f.dtFecIni.Value = Today.AddDays(-4)
+        Espera(Function() Not f.pbUpdate.Visible)
         Assert.Equal("6:dw: 10:dw: 17:vista: 18:vista: 19:vista:", Ventas())
     End Sub
 
